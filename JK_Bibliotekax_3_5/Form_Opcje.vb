@@ -24,7 +24,7 @@ Public Class Form_Opcje
         Siatka.Rows.Clear()
         For Each Nazwa In Ustawienia_Polaczenia
             Dim Wartosc = Rejestr_Odczytaj(Nazwa, False)
-            Siatka.Rows.Add(Nazwa, IIf(Nazwa.Contains("Haslo"), JK_Kr(Wartosc, False), Wartosc))
+            Siatka.Rows.Add(Nazwa, If(Nazwa.Contains("Haslo"), JK_Kr(Wartosc, False), Wartosc))
         Next
         If Parametry IsNot Nothing Then
             For Each Para As String() In Parametry
@@ -38,7 +38,7 @@ Public Class Form_Opcje
         For Each Wiersz As DataGridViewRow In Siatka.Rows
             Dim Nazwa As String = Wiersz.Cells(0).Value
             Dim Wartosc As String = Wiersz.Cells(1).Value & ""
-            Rejestr_Zapisz(Nazwa, IIf(Nazwa.Contains("Haslo"), JK_Kr(Wartosc, True), Wartosc), False)
+            Rejestr_Zapisz(Nazwa, If(Nazwa.Contains("Haslo"), JK_Kr(Wartosc, True), Wartosc), False)
         Next
         DialogResult = DialogResult.OK
         Hide()

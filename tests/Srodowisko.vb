@@ -33,19 +33,27 @@ Public Module Srodowisko
         Tabela_WykonajPolecenie(Sql, Firma2, 0)
     End Sub
 
-    Public Function Optima_Wartosc(ByVal Sql As String) As Object
-        Dim t = Tabela_Select(Sql, "(SELECT 1) AS x", "")
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
-    End Function
-
     Public Sub Sklep_Sql(ByVal Sql As String)
         Tabela_WykonajPolecenie_MySQL(Sql, Sklep(0), Sklep(1), Sklep(2), Sklep(3))
     End Sub
 
-    Public Function Sklep_Wartosc(ByVal Sql As String) As Object
-        Dim t = Tabela_Select_MySQL(Sql, "DUAL", "", "", Sklep(0), Sklep(1), Sklep(2), Sklep(3))
-        Return If(t.Rows.Count = 0, Nothing, t.Rows(0)(0))
+    Public Function Sklep_Select(ByVal Kolumny As String, ByVal Tabela As String, ByVal Warunek As String) As DataTable
+        Return Tabela_Select_MySQL(Kolumny, Tabela, Warunek, "", Sklep(0), Sklep(1), Sklep(2), Sklep(3))
     End Function
+
+    ''' <summary>Rows joined as "a|b;c|d", numbers in plain form.</summary>
+    Public Function Tekst(ByVal t As DataTable) As String
+        Return String.Join(";", t.Rows.Cast(Of DataRow).Select(Function(w) String.Join("|", w.ItemArray.Select(Function(v) If(TypeOf v Is Decimal, CDec(v).ToString("0.####", Globalization.CultureInfo.InvariantCulture), v.ToString)))))
+    End Function
+
+    ''' <summary>Empties the documents, items and the shop's tables.</summary>
+    Public Sub Wyczysc()
+        Okno()
+        Optima("DELETE FROM cdn.TraNag; DELETE FROM cdn.TraElem; DELETE FROM cdn.Towary; DELETE FROM cdn.TwrCeny; DELETE FROM cdn.Kontrahenci WHERE Knt_KntId > 1; DELETE FROM cdn.Magazyny; DELETE FROM cdn.TwrIlosci; DELETE FROM cdn.DefAtrybuty; DELETE FROM cdn.TwrAtrybuty")
+        For Each t In {"ps_orders", "ps_order_detail", "ps_carrier", "ps_address", "ps_product_attribute", "ps_stock_available", "delivery", "delivery_position", "product", "currency", "stany_magazynowe"}
+            Sklep_Sql("DELETE FROM " & t)
+        Next
+    End Sub
 
     ''' <summary>Runs the checked tasks as a tick does behind the demo check, then unchecks them.</summary>
     Public Sub Uruchom(ByVal ParamArray Zadania() As ToolStripButton)
