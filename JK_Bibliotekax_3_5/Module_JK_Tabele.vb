@@ -9,7 +9,7 @@ Imports MySqlConnector
 ''' </summary>
 Public Module Module_JK_Tabele
     ''' <summary>The connection settings that the settings window edits.</summary>
-    Public ReadOnly Ustawienia_Polaczenia As String() = {"Serwer_Provider", "Serwer_Nazwa", "Serwer_Uzytkownik", "Serwer_Haslo", "Serwer_Baza_Akronim", "Serwer_Baza_Konfiguracja", "Sciezka_Optima", "Nakladka_Operator", "Nakladka_Haslo"}
+    Friend ReadOnly Ustawienia_Polaczenia As String() = {"Serwer_Provider", "Serwer_Nazwa", "Serwer_Uzytkownik", "Serwer_Haslo", "Serwer_Baza_Akronim", "Serwer_Baza_Konfiguracja", "Sciezka_Optima", "Nakladka_Operator", "Nakladka_Haslo"}
 
     Private _Fabryka As DbProviderFactory
 
