@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Settings window: a grid of name and value for the connection settings and every pair of
-''' Parametry. It shows the stored value (the default where the key is missing); Zapisz stores the
-''' values, passwords (names with "Haslo") through JK_Kr.
+''' Parametry. Each time it is shown it holds the stored values (the default where the key is
+''' missing); Zapisz stores them, passwords (names with "Haslo") through JK_Kr.
 ''' </summary>
 Public Class Form_Opcje
     Inherits Form
@@ -20,7 +20,12 @@ Public Class Form_Opcje
         AddHandler Zapisz.Click, AddressOf Zapisz_Click
     End Sub
 
-    Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+    Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+        If Visible Then Wypelnij()
+        MyBase.OnVisibleChanged(e)
+    End Sub
+
+    Private Sub Wypelnij()
         Siatka.Rows.Clear()
         For Each Nazwa In Ustawienia_Polaczenia
             Dim Wartosc = Rejestr_Odczytaj(Nazwa, False)
@@ -31,7 +36,6 @@ Public Class Form_Opcje
                 Siatka.Rows.Add(Para(0), IIf(Rejestr_Czy_jest(Para(0), False), Rejestr_Odczytaj(Para(0), False), Para(1)))
             Next
         End If
-        MyBase.OnLoad(e)
     End Sub
 
     Private Sub Zapisz_Click(ByVal sender As Object, ByVal e As EventArgs)
