@@ -49,26 +49,17 @@ Public Module Module_JK_Tabele
     End Sub
 
     Private Function Wypelnij(ByVal Polecenie As DbCommand, ByVal Adapter As DbDataAdapter) As DataTable
-        Dim Tabela As New DataTable
-        Try
-            Using Polecenie.Connection
-                Adapter.SelectCommand = Polecenie
-                Adapter.Fill(Tabela)
-            End Using
-        Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd zapytania: " & Polecenie.CommandText & vbNewLine & ex.Message)
-        End Try
-        Return Tabela
+        Wypelnij = New DataTable
+        Using Polecenie.Connection
+            Adapter.SelectCommand = Polecenie
+            Adapter.Fill(Wypelnij)
+        End Using
     End Function
 
     Private Sub Wykonaj(ByVal Polecenie As DbCommand)
-        Try
-            Using Polecenie.Connection
-                Polecenie.ExecuteNonQuery()
-            End Using
-        Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd polecenia: " & Polecenie.CommandText & vbNewLine & ex.Message)
-        End Try
+        Using Polecenie.Connection
+            Polecenie.ExecuteNonQuery()
+        End Using
     End Sub
 
     Private Function Zapytanie(ByVal Kolumny As String, ByVal Tabela As String, ByVal Warunek As String, ByVal Kolejnosc As String) As String
@@ -88,7 +79,7 @@ Public Module Module_JK_Tabele
             Dim p = Polecenie(Sql, Konfiguracja, Czas)
             Return Wypelnij(p, _Fabryka.CreateDataAdapter)
         Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd połączenia z bazą: " & Sql & vbNewLine & ex.Message)
+            Form_Status_Dodaj_Opis("#CBłąd bazy danych: " & Sql & vbNewLine & ex.Message)
             Return New DataTable
         End Try
     End Function
@@ -97,7 +88,7 @@ Public Module Module_JK_Tabele
         Try
             Wykonaj(Polecenie(Sql, Konfiguracja, Czas))
         Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd połączenia z bazą: " & Sql & vbNewLine & ex.Message)
+            Form_Status_Dodaj_Opis("#CBłąd bazy danych: " & Sql & vbNewLine & ex.Message)
         End Try
     End Sub
 
@@ -112,7 +103,7 @@ Public Module Module_JK_Tabele
         Try
             Return Wypelnij(Polecenie_MySQL(Sql, Serwer, Uzytkownik, Haslo, Baza), New MySqlDataAdapter)
         Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd połączenia z bazą " & Baza & ": " & ex.Message)
+            Form_Status_Dodaj_Opis("#CBłąd bazy danych " & Baza & ": " & Sql & vbNewLine & ex.Message)
             Return New DataTable
         End Try
     End Function
@@ -121,7 +112,7 @@ Public Module Module_JK_Tabele
         Try
             Wykonaj(Polecenie_MySQL(Sql, Serwer, Uzytkownik, Haslo, Baza))
         Catch ex As Exception
-            Form_Status_Dodaj_Opis("#CBłąd połączenia z bazą " & Baza & ": " & ex.Message)
+            Form_Status_Dodaj_Opis("#CBłąd bazy danych " & Baza & ": " & Sql & vbNewLine & ex.Message)
         End Try
     End Sub
 End Module
