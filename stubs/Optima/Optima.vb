@@ -95,12 +95,19 @@ Namespace CDNBase
         Public Function Item(ByVal Filtr As String) As Object
             Return Sesja.CreateObject(ProgId, Filtr)
         End Function
+    End Class
 
-        ''' <summary>A new object of the session, stored by its Save.</summary>
-        Protected Function Dodaj(ByVal o As Obiekt) As Object
-            o.Sesja = Sesja
-            Sesja.Nowe.Add(o)
-            Return o
+    ''' <summary>A collection whose AddNew gives a new object of the session, stored by its Save.</summary>
+    Public Class Kolekcja(Of T As {Obiekt, New})
+        Inherits Kolekcja
+
+        Public Sub New(ByVal Sesja As AdoSession, ByVal ProgId As String)
+            MyBase.New(Sesja, ProgId)
+        End Sub
+
+        Public Function AddNew() As T
+            AddNew = New T With {.Sesja = Sesja}
+            Sesja.Nowe.Add(AddNew)
         End Function
     End Class
 
@@ -117,15 +124,11 @@ End Namespace
 
 Namespace CDNHlmn
     Public Class DokumentyHaMag
-        Inherits CDNBase.Kolekcja
+        Inherits CDNBase.Kolekcja(Of IDokumentHaMag)
 
         Public Sub New(ByVal Sesja As CDNBase.AdoSession, ByVal ProgId As String)
             MyBase.New(Sesja, ProgId)
         End Sub
-
-        Public Function AddNew() As IDokumentHaMag
-            Return Dodaj(New IDokumentHaMag)
-        End Function
     End Class
 
     Public Class IDokumentHaMag
@@ -184,15 +187,11 @@ End Namespace
 
 Namespace CDNHeal
     Public Class Kontrahenci
-        Inherits CDNBase.Kolekcja
+        Inherits CDNBase.Kolekcja(Of Kontrahent)
 
         Public Sub New(ByVal Sesja As CDNBase.AdoSession, ByVal ProgId As String)
             MyBase.New(Sesja, ProgId)
         End Sub
-
-        Public Function AddNew() As Kontrahent
-            Return Dodaj(New Kontrahent)
-        End Function
     End Class
 
     Public Class Kontrahent
