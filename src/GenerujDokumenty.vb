@@ -17,6 +17,7 @@ Module GenerujDokumenty
     Public Tablica_Sklepow As New ArrayList
     Public Tablica_Sklepow_FZ As New ArrayList
     Public Tablica_Stanow As New ArrayList
+    Private Stany_Wyslane As New HashSet(Of String)
 
     Public GenerujDokumenty_BLAD As Boolean = False
     Public Form_Status As New JK_Bibliotekax_3_5.Form_Status
@@ -133,7 +134,7 @@ Module GenerujDokumenty
             ' ***************************************************************************************
             Dim Tablica As DataTable = Nothing
 
-            Tablica = Tabela_Select_MySQL("id_address_invoice, id_carrier, id_shop, id_order , id_customer, payment ,module ,reference ,total_shipping, total_discounts, total_products_wt, total_products", "ps_orders", IIf(_bez_kontroli_pobranych_dokumentow = True, "", " w_optimie<>1 and ") & " (current_state in (" & ps_orders_current_state & "))", IIf(_bez_kontroli_pobranych_dokumentow = True, "", "id_order DESC LIMIT " & JK_Rejestry.Rejestr_Odczytaj("Przy testach odczytaj ostatnie x zapisów", False).ToString), Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
+            Tablica = Tabela_Select_MySQL("id_address_invoice, id_carrier, id_shop, id_order , id_customer, payment ,module ,reference ,total_shipping, total_discounts, total_products_wt, total_products", "ps_orders", IIf(_bez_kontroli_pobranych_dokumentow = True, "", " w_optimie<>1 and ") & " (current_state in (" & ps_orders_current_state & "))", IIf(_bez_kontroli_pobranych_dokumentow = True, "id_order DESC LIMIT " & JK_Rejestry.Rejestr_Odczytaj("Przy testach odczytaj ostatnie x zapisów", False).ToString, ""), Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
 
             Form_Fiskal.TSL_Status.Text = "Importowanie paragonów z bazy " & Sklep(3).ToString
             Form_Fiskal.TS_Lewy.Refresh()
@@ -199,6 +200,8 @@ Module GenerujDokumenty
                         Try
                             _dostawa.Add(New Object() {dostawa_optima_nazwa(Array.IndexOf(dostawa_presta_nazwa, Tabela_carrier.Rows(0).Item("name").ToString.Trim)), wiersz_t("total_shipping")})
                         Catch ex As Exception
+                            JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CNie znalazłem formy dostawy! => " & Tabela_carrier.Rows(0).Item("name").ToString.Trim & " dla id_order = " & id_order)
+                            If wiersz_t("total_shipping") <> 0 Then czy_zapisac_sesje = False
                             Dim Poprawione_tekst As Object = ""
                         End Try
                     Else
@@ -211,6 +214,7 @@ Module GenerujDokumenty
                         _platnosc.Add(New Object() {platnosc_optima_FPL(indeks_platnosci), indeks_platnosci})
                     Catch Blad_Platnosci As Exception
                         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CNie znalazłem formy płatności! => " & wiersz_t("payment").ToString.Trim & vbNewLine & vbNewLine & Blad_Platnosci.Message)
+                        czy_zapisac_sesje = False
                         Dim Poprawione_tekst As Object = ""
                     End Try
 
@@ -299,7 +303,7 @@ Module GenerujDokumenty
                         If JK_Null(tablica_tmp.Rows(0).Item("vat_number"), "").ToString.Trim <> "" Then
                             Podmiot = Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nip = '" & Tekst_SQL(Replace(Replace(JK_Null(tablica_tmp.Rows(0).Item("vat_number"), ""), " ", ""), "-", "")) & "' ")
                         Else
-                            Podmiot = Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 = '" & Tekst_SQL(Podmiot_Firma_Nazwa) & "' ")
+                            Podmiot = Sesja.CreateObject("CDN.Kontrahenci").Item("Knt_Nazwa1 = '" & Tekst_SQL(Mid(Podmiot_Firma_Nazwa, 1, 50).Trim) & "' ")
                         End If
 
 
@@ -476,6 +480,7 @@ Module GenerujDokumenty
                         Towar_Kod = elem_array(0)(0).ToString.Trim
                         wiersz_ramelek.TowarKod = elem_array(0)(0).ToString.Trim
                         Dim cena_elem_array As Decimal = elem_array(0)(1)
+                        If _kwota_rabatu <> 0 Then cena_elem_array = cena_elem_array - Math.Round(_kwota_rabatu * cena_elem_array / _kwota_koszyka, 2)
                         If elem_array(1) = Stawka_vat Then
                             If numer_pozycji = 1 Then
                                 wiersz_ramelek.Cena0 = cena_elem_array + Cena_Przed_zaokragen + Cena_Po_zaokraglen
@@ -644,6 +649,9 @@ Module GenerujDokumenty
                                 JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CBłąd towar nie posiada kodu!" & vbNewLine & vbNewLine & "pole id w tabeli product = " & wiersz_dp.Item("product_id"))
                                 Blad_Pozycji = True
                             End If
+                        Else
+                            JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CBłąd nie znalazłem towaru!" & vbNewLine & vbNewLine & "pole id w tabeli product = " & wiersz_dp.Item("product_id"))
+                            Blad_Pozycji = True
                         End If
                     Next
                     ' ---------------------------------------------------------------------------------
@@ -806,6 +814,7 @@ Module GenerujDokumenty
         ' wysyłanie stanów
         ' ----------------------------------------------------------------------------------------------------------------------------
         If Form_Fiskal.TSB_S.Checked = True Then
+            Stany_Wyslane.Clear()
             Dim Magazyny_tekst As String = JK_Bibliotekax_3_5.JK_Rejestry.Rejestr_Odczytaj("Magazyny firma 1", False).ToString.ToUpper
             Dim Magazyny_array() As String = Magazyny_tekst.Split(";")
             For Each _magazyn As String In Magazyny_array
@@ -942,7 +951,7 @@ Module GenerujDokumenty
             JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
             My.Application.DoEvents()
             ' ***************************************************************************************
-            Dim Tablica As DataTable = JK_Bibliotekax_3_5.Tabela_Select("CDN.Towary.Twr_Kod", "CDN.DefAtrybuty INNER JOIN CDN.TwrAtrybuty ON CDN.DefAtrybuty.DeA_DeAId = CDN.TwrAtrybuty.TwA_DeAId RIGHT OUTER JOIN CDN.Towary ON CDN.TwrAtrybuty.TwA_TwrId = CDN.Towary.Twr_TwrId", "(ISNULL ((SELECT ISNULL(TwI_Dostepne, 0) AS TwI_Dostepne FROM dbo.JK_Dostepne_MAG_TWR('" & Format(Now, "yyyy-MM-dd") & "', " & _Magazyn_id & ", CDN.Towary.Twr_TwrId) AS JK_Dostepne_MAG_TWR_1), 0) = 0) OR (UPPER(ISNULL(CDN.TwrAtrybuty.TwA_WartoscTxt, N'')) <> N'TAK') AND (CDN.DefAtrybuty.DeA_Kod = '" & JK_Bibliotekax_3_5.JK_Rejestry.Rejestr_Odczytaj("Atrybut z wartością TAK oznaczający że należy wysyłać stan magazynowy", False).ToString.ToUpper.Trim & "')", "CDN.Towary.Twr_Kod ", czy_konfiguracja)
+            Dim Tablica As DataTable = JK_Bibliotekax_3_5.Tabela_Select("CDN.Towary.Twr_Kod", "CDN.DefAtrybuty INNER JOIN CDN.TwrAtrybuty ON CDN.DefAtrybuty.DeA_DeAId = CDN.TwrAtrybuty.TwA_DeAId RIGHT OUTER JOIN CDN.Towary ON CDN.TwrAtrybuty.TwA_TwrId = CDN.Towary.Twr_TwrId", "(ISNULL ((SELECT ISNULL(TwI_Dostepne, 0) AS TwI_Dostepne FROM dbo.JK_Dostepne_MAG_TWR('" & Format(Now, "yyyy-MM-dd") & "', " & _Magazyn_id & ", CDN.Towary.Twr_TwrId) AS JK_Dostepne_MAG_TWR_1), 0) = 0) AND NOT EXISTS (SELECT * FROM dbo.JK_Dostepne_not_MAG_TWR('" & Format(Now, "yyyy-MM-dd") & "', " & _Magazyn_id & ", CDN.Towary.Twr_TwrId) WHERE TwI_Dostepne > 0) OR (UPPER(ISNULL(CDN.TwrAtrybuty.TwA_WartoscTxt, N'')) <> N'TAK') AND (CDN.DefAtrybuty.DeA_Kod = '" & JK_Bibliotekax_3_5.JK_Rejestry.Rejestr_Odczytaj("Atrybut z wartością TAK oznaczający że należy wysyłać stan magazynowy", False).ToString.ToUpper.Trim & "')", "CDN.Towary.Twr_Kod ", czy_konfiguracja)
             ' ***************************************************************************************
             Dim Tablica_db As DataTable = Nothing
             Dim wiersz_t As DataRow
@@ -1062,10 +1071,11 @@ Module GenerujDokumenty
             For Each wiersz_t In Tablica.Rows
                 Tablica_db = Tabela_Select_MySQL(" reference ", "ps_product_attribute", "reference ='" & wiersz_t("Twr_Kod") & "'", "", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
                 If Tablica_db.Rows.Count > 0 Then
-                    ' aktualizacja ilosci
+                    ' aktualizacja ilosci; kolejny magazyn dolicza swój stan
+                    Dim Dolicz As String = IIf(Stany_Wyslane.Add(wiersz_t("Twr_Kod").ToString), "", "`quantity`+")
                     Form_Fiskal.TSL_Status.Text = "Aktualizacja stanów magazynowych (" & wiersz_t("Twr_Kod") & ") w bazie " & Sklep(3).ToString
-                    Tabela_WykonajPolecenie_MySQL("update `ps_product_attribute` set `quantity`=" & wiersz_t("TwI_Dostepne").ToString.Replace(",", ".") & "  WHERE  `reference` = '" & wiersz_t("Twr_Kod") & "'", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
-                    Tabela_WykonajPolecenie_MySQL("UPDATE `ps_stock_available` SET `quantity`=" & wiersz_t("TwI_Dostepne").ToString.Replace(",", ".") & " WHERE `ps_stock_available`.`id_product_attribute` = (SELECT `ps_product_attribute`.`id_product_attribute` FROM `ps_product_attribute` WHERE `reference` = '" & wiersz_t("Twr_Kod") & "' LIMIT 1)", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
+                    Tabela_WykonajPolecenie_MySQL("update `ps_product_attribute` set `quantity`=" & Dolicz & wiersz_t("TwI_Dostepne").ToString.Replace(",", ".") & "  WHERE  `reference` = '" & wiersz_t("Twr_Kod") & "'", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
+                    Tabela_WykonajPolecenie_MySQL("UPDATE `ps_stock_available` SET `quantity`=" & Dolicz & wiersz_t("TwI_Dostepne").ToString.Replace(",", ".") & " WHERE `ps_stock_available`.`id_product_attribute` = (SELECT `ps_product_attribute`.`id_product_attribute` FROM `ps_product_attribute` WHERE `reference` = '" & wiersz_t("Twr_Kod") & "' LIMIT 1)", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
                 End If
                 Form_Fiskal.TS_Lewy.Refresh()
                 JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)

@@ -47,22 +47,35 @@ Public Class Testy_PA
     End Sub
 
     <Fact>
-    Public Sub Nieznany_towar_nie_zapisuje_zamowienia_i_loguje_blad()
+    Public Sub Nieznany_towar_lub_forma_dostawy_nie_zapisuje_zamowienia_i_loguje_blad()
         Zamowienie(4, 1, 1, 0, "(#, 'BRAK', 100, 1)")
         Zamowienie(5, 1, 1, 0, "(#, 'T2', 100, 1)")
+        Zamowienie(9, 1, 1, 0, "(#, 'T2', 100, 1)")
+        Sklep_Sql("INSERT INTO ps_carrier (id_carrier, name) VALUES (2, 'Kurier spoza listy'); UPDATE ps_orders SET id_carrier = 2 WHERE id_order = 9")
         Uruchom(Okno().TSB_I_PA)
-        Assert.Matches("^305\|5\|", Dokumenty())
-        Assert.Equal("0;1", Tekst(Sklep_Select("w_optimie", "ps_orders", "id_order IN (4, 5) ORDER BY id_order")))
+        Assert.Matches("^305\|5\|[^;]*$", Dokumenty())
+        Assert.Equal("0;1;0", Tekst(Sklep_Select("w_optimie", "ps_orders", "id_order IN (4, 5, 9) ORDER BY id_order")))
         Assert.Contains(">>BRAK<<", File.ReadAllText(Plik_Logu))
+        Assert.Contains("Kurier spoza listy", File.ReadAllText(Plik_Logu))
     End Sub
 
     <Fact>
-    Public Sub Koszt_dostawy_i_platnosci_rozlozony_na_pozycje_o_najnizszym_VAT()
+    Public Sub Nabywca_bez_NIP_z_nazwa_ponad_50_znakow_jest_odnajdywany_przy_kolejnym_zamowieniu()
+        Sklep_Sql("INSERT INTO ps_address (id_address, vat_number, company) VALUES (3, '', 'Przedsiębiorstwo Handlowo-Usługowe Długa Nazwa Sp. z o.o.')")
+        Zamowienie(7, 3, 1, 0, "(#, 'T1', 100, 1)")
+        Uruchom(Okno().TSB_I_PA)
+        Zamowienie(8, 3, 1, 0, "(#, 'T2', 100, 1)")
+        Uruchom(Okno().TSB_I_PA)
+        Assert.Equal("2|1|1", Tekst(Tabela_Select("count(*), count(DISTINCT TrN_PodID), (SELECT count(*) FROM cdn.Kontrahenci WHERE Knt_KntId > 1)", "cdn.TraNag", "")))
+    End Sub
+
+    <Fact>
+    Public Sub Koszt_dostawy_i_platnosci_rozlozony_na_pozycje_o_najnizszym_VAT_po_rabacie()
         Optima("INSERT INTO cdn.TwrCeny (TwC_TwrID, TwC_TwCNumer, TwC_Wartosc) SELECT Twr_TwrId, 2, 8 FROM cdn.Towary WHERE Twr_Kod = 'D9'")
         Optima("INSERT INTO cdn.Towary (Twr_Kod) VALUES ('P4'); INSERT INTO cdn.TwrCeny (TwC_TwrID, TwC_TwCNumer, TwC_Wartosc) SELECT Twr_TwrId, 2, 2 FROM cdn.Towary WHERE Twr_Kod = 'P4'")
-        Zamowienie(6, 1, 2, 0, "(#, 'T5', 30, 1), (#, 'T1', 50, 1), (#, 'T6', 40, 2)")
+        Zamowienie(6, 1, 2, 10, "(#, 'T5', 30, 1), (#, 'T1', 30, 1), (#, 'T6', 20, 2)")
         Uruchom(Okno().TSB_I_PA)
-        Assert.Matches("\|T5:33.34x1,T1:50.00x1,T6:43.33x2$", Dokumenty())
+        Assert.Matches("\|T5:30.34x1,T1:27.00x1,T6:21.33x2$", Dokumenty())
     End Sub
 
     <Fact>

@@ -16,7 +16,7 @@ Public Class Testy_Stany
     End Sub
 
     Private Function Stany() As String
-        Return Tekst(Sklep_Select("stmag_kodtowaru, stmag_magazyn, stmag_ilosc", "stany_magazynowe", "1 ORDER BY stmag_kodtowaru")) & " / " &
+        Return Tekst(Sklep_Select("stmag_kodtowaru, stmag_magazyn, stmag_ilosc", "stany_magazynowe", "1 ORDER BY stmag_kodtowaru, stmag_magazyn")) & " / " &
             Tekst(Sklep_Select("a.reference, a.quantity, s.quantity", "ps_product_attribute a JOIN ps_stock_available s ON s.id_product_attribute = a.id_product_attribute", "1 ORDER BY a.reference"))
     End Function
 
@@ -35,5 +35,17 @@ Public Class Testy_Stany
         Sklep_Sql("INSERT INTO stany_magazynowe (stmag_kodtowaru, stmag_magazyn, stmag_ilosc) VALUES ('S1', 'MAG', 7), ('S3', 'MAG', 5), ('S9', 'MAG_B', 5)")
         Uruchom(Okno().TSB_S_zeruj)
         Assert.Equal("S1|MAG|7;S3|MAG|0;S9|MAG_B|0 / S1|0|0;S3|0|0;S9|0|0", Stany())
+    End Sub
+    <Fact>
+    Public Sub Sklep_dostaje_sume_magazynow_a_zerowanie_pomija_towar_dostepny_w_innym_magazynie()
+        ' S1: 7 in MAG and 5 in MAG1; S3: nothing in MAG, 4 in MAG1.
+        Optima("INSERT INTO cdn.Magazyny (Mag_MagId, Mag_Symbol) VALUES (2, 'MAG1'); INSERT INTO cdn.TwrIlosci (TwI_TwrId, TwI_MagId, TwI_Data, TwI_Ilosc) VALUES (1, 2, current_date, 5), (3, 2, current_date, 4)")
+        Rejestr_Zapisz("Magazyny firma 1", "MAG;MAG1", False)
+        Try
+            Uruchom(Okno().TSB_S, Okno().TSB_S_zeruj)
+        Finally
+            Rejestr_Zapisz("Magazyny firma 1", "MAG", False)
+        End Try
+        Assert.Equal("S1|MAG|7;S1|MAG1|5;S3|MAG|0;S3|MAG1|4;S9|MAG_B|0 / S1|12|12;S3|4|4;S9|0|0", Stany())
     End Sub
 End Class
