@@ -100,8 +100,8 @@ Public Class Form_Fiskal
         TSL_Status.Text = "Status " & IIf(TSB_C.Checked, " - czuwanie " & IIf(TSB_F.Checked, "z fiskalizacją ", "bez fiskalizacji "), " - czuwanie wstrzymane")
     End Sub
     ''' <summary>
-    ''' Each pair is a setting name and its default. The names at 407-416 must match the keys read
-    ''' in Form_Fiskal_Load character for character, or Load reads a missing key.
+    ''' Each pair is a setting name and its default. The names that Form_Fiskal_Load reads must match
+    ''' these character for character, or Load reads a missing key.
     ''' </summary>
     Public Sub New()
 
@@ -223,7 +223,7 @@ Public Class Form_Fiskal
     End Sub
 
     ''' <summary>
-    ''' Creates four table-valued functions in dbo, only when sys.objects has no function of that
+    ''' Creates five table-valued functions in dbo, only when sys.objects has no function of that
     ''' name. An existing function is never altered, so changes to the SQL text here reach only
     ''' databases where the function does not yet exist.
     ''' </summary>
@@ -319,7 +319,7 @@ Public Class Form_Fiskal
     ''' "Wykonaj teraz" runs a tick at once. The tick restarts Timer3 only when Czuwaj is on, which
     ''' also restarts the countdown.
     ''' </summary>
-    Private Sub ToolStripButton1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSB_Wykonaj.Click
+    Private Sub TSB_Wykonaj_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSB_Wykonaj.Click
         timer3_Tick(sender, e)
     End Sub
 End Class
