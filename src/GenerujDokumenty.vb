@@ -120,7 +120,7 @@ Module GenerujDokumenty
         Form_Fiskal.TS_Lewy.Refresh()
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
 
-        Dim czy_generowac_wz_do_pa_FZ As Boolean = (JK_Rejestry.Rejestr_Odczytaj("Generuj WZ do Paragonów", False).ToString.ToUpper = "TAK")
+        Dim czy_generowac_wz_do_pa As Boolean = (JK_Rejestry.Rejestr_Odczytaj("Generuj WZ do Paragonów", False).ToString.ToUpper = "TAK")
 
         Dim czy_zapisac_sesje As Boolean = False
 
@@ -178,17 +178,17 @@ Module GenerujDokumenty
                     _platnosc = New ArrayList
                     ' ***************************************************************************************
 
-                    Dim Kwota_transportu As Double
+                    Dim Rabat_pozycji As Double
 
                     ' szukanie pozycji dokumentu
                     Dim Tablica_Pozycje As DataTable = Tabela_Select_MySQL("product_reference, unit_price_tax_incl , product_quantity", "ps_order_detail", "id_order=" & id_order, "", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
 
                     ' pakowanie pozycji do tablicy "Array_Pozycje"
-                    Kwota_transportu = 0.0
+                    Rabat_pozycji = 0.0
                     Dim wiersz_tp As DataRow
                     For Each wiersz_tp In Tablica_Pozycje.Rows
                         My.Application.DoEvents()
-                        Array_Pozycje.Add(New Object() {wiersz_tp("product_reference"), wiersz_tp("unit_price_tax_incl"), Kwota_transportu, wiersz_tp("product_quantity")})
+                        Array_Pozycje.Add(New Object() {wiersz_tp("product_reference"), wiersz_tp("unit_price_tax_incl"), Rabat_pozycji, wiersz_tp("product_quantity")})
                     Next
 
                     ' szukanie formy dostawy
@@ -218,7 +218,7 @@ Module GenerujDokumenty
                         Dim Poprawione_tekst As Object = ""
                     End Try
 
-                    Dodaj_PA(wiersz_t("id_order") & "", czy_generowac_wz_do_pa_FZ, Array_Pozycje, _dostawa, _platnosc, wiersz_t("total_discounts"), wiersz_t("total_products_wt"), wiersz_t("id_address_invoice"), Sklep, czy_zapisac_sesje, wiersz_t("id_shop") = _Id_Shop_Wliczaj_Transport)
+                    Dodaj_PA(wiersz_t("id_order") & "", czy_generowac_wz_do_pa, Array_Pozycje, _dostawa, _platnosc, wiersz_t("total_discounts"), wiersz_t("total_products_wt"), wiersz_t("id_address_invoice"), Sklep, czy_zapisac_sesje, wiersz_t("id_shop") = _Id_Shop_Wliczaj_Transport)
 
                     If czy_zapisac_sesje = True Then
                         Try
@@ -253,15 +253,15 @@ Module GenerujDokumenty
         Return Replace(_tekst & "", "'", "''")
     End Function
 
-    Private Sub Dodaj_PA(ByVal _Numer_Obcy_id_order As String, ByVal gen_WZ As Boolean, ByVal poz_array_elem1 As ArrayList, ByVal _dostawa As ArrayList, ByVal _platnosc As ArrayList, ByVal _kwota_rabatu As Double, ByVal _kwota_koszyka As Double, ByVal _klient_id As Integer, ByVal elem_Tablica_Sklepow As Object, ByRef _czy_zapisac_sesje As Boolean, ByVal _Doliczac_Transport As Boolean)
+    Private Sub Dodaj_PA(ByVal _Numer_Obcy_id_order As String, ByVal gen_WZ As Boolean, ByVal _pozycje As ArrayList, ByVal _dostawa As ArrayList, ByVal _platnosc As ArrayList, ByVal _kwota_rabatu As Double, ByVal _kwota_koszyka As Double, ByVal _klient_id As Integer, ByVal elem_Tablica_Sklepow As Object, ByRef _czy_zapisac_sesje As Boolean, ByVal _Doliczac_Transport As Boolean)
         ' -------------------------------------------------------------------------------------------------------
         My.Application.DoEvents()
         Dim Towar_Kod As String = ""
         Dim kategoria As CDNHeal.Kategoria
         Dim Dokument As CDNHlmn.IDokumentHaMag
-        Dim klienci As CDNBase.ClientCollection
+        Dim elementy As CDNBase.ClientCollection
         Try
-            If poz_array_elem1.Count > 0 Then
+            If _pozycje.Count > 0 Then
                 Dokument = Dokumenty.AddNew
                 Dokument.NumerObcy = _Numer_Obcy_id_order.ToString
 
@@ -427,14 +427,14 @@ Module GenerujDokumenty
                     End If
                 End If
                 Dokument.Finalny = 0
-                klienci = Dokument.Elementy
-                Dim wiersz_ramelek As CDNHlmn.ElementHaMag
+                elementy = Dokument.Elementy
+                Dim element As CDNHlmn.ElementHaMag
 
                 If _Koszt_Pobrania_Do_Ceny_Towarow = True And _Doliczac_Transport = True Then
 
                     ' Aby Cena Paragonowa była doliczana do SPRZEDAŻ TOWARU
 
-                    Dim Array_Pogrupowane_WZ_FZ As New ArrayList
+                    Dim Array_Pozycje_Stawki As New ArrayList
                     Dim Kwota_transportu As Single = 0.0
                     Dim elem_array As Object
                     For Each elem_array In _dostawa
@@ -455,16 +455,16 @@ Module GenerujDokumenty
 
                     ' szukanie najniższej stawki vat
                     Dim Stawka_vat As Decimal = 99
-                    For Each elem_array In poz_array_elem1
+                    For Each elem_array In _pozycje
                         My.Application.DoEvents()
                         Dim tablica_stawka As DataTable = JK_Bibliotekax_3_5.Tabela_Select("Twr_Stawka, Twr_Flaga", "cdn.towary", "twr_kod='" & Tekst_SQL(elem_array(0).ToString.Trim) & "'")
                         If tablica_stawka.Rows.Count > 0 Then
                             If tablica_stawka.Rows(0).Item("Twr_Stawka") < Stawka_vat Then Stawka_vat = tablica_stawka.Rows(0).Item("Twr_Stawka")
-                            Array_Pogrupowane_WZ_FZ.Add(New Object() {elem_array, tablica_stawka.Rows(0).Item("Twr_Stawka")})
+                            Array_Pozycje_Stawki.Add(New Object() {elem_array, tablica_stawka.Rows(0).Item("Twr_Stawka")})
                         End If
                     Next
                     Dim ilosc_pozycji_o_mniejszym_vat As Integer = 0
-                    For Each elem_array In Array_Pogrupowane_WZ_FZ
+                    For Each elem_array In Array_Pozycje_Stawki
                         My.Application.DoEvents()
                         If Stawka_vat = elem_array(1) Then ilosc_pozycji_o_mniejszym_vat = ilosc_pozycji_o_mniejszym_vat + elem_array(0)(3)
                     Next
@@ -474,37 +474,37 @@ Module GenerujDokumenty
 
                     Dim numer_pozycji As Integer = 1
 
-                    For Each elem_array In Array_Pogrupowane_WZ_FZ
+                    For Each elem_array In Array_Pozycje_Stawki
                         My.Application.DoEvents()
-                        wiersz_ramelek = klienci.AddNew
+                        element = elementy.AddNew
                         Towar_Kod = elem_array(0)(0).ToString.Trim
-                        wiersz_ramelek.TowarKod = elem_array(0)(0).ToString.Trim
+                        element.TowarKod = elem_array(0)(0).ToString.Trim
                         Dim cena_elem_array As Decimal = elem_array(0)(1)
                         If _kwota_rabatu <> 0 Then cena_elem_array = cena_elem_array - Math.Round(_kwota_rabatu * cena_elem_array / _kwota_koszyka, 2)
                         If elem_array(1) = Stawka_vat Then
                             If numer_pozycji = 1 Then
-                                wiersz_ramelek.Cena0 = cena_elem_array + Cena_Przed_zaokragen + Cena_Po_zaokraglen
+                                element.Cena0 = cena_elem_array + Cena_Przed_zaokragen + Cena_Po_zaokraglen
                             Else
-                                wiersz_ramelek.Cena0 = cena_elem_array + Cena_Przed_zaokragen
+                                element.Cena0 = cena_elem_array + Cena_Przed_zaokragen
                             End If
                             numer_pozycji = numer_pozycji + 1
                         Else
-                            wiersz_ramelek.Cena0 = cena_elem_array
+                            element.Cena0 = cena_elem_array
                         End If
-                        wiersz_ramelek.Rabat = elem_array(0)(2)
-                        wiersz_ramelek.Ilosc = elem_array(0)(3)
+                        element.Rabat = elem_array(0)(2)
+                        element.Ilosc = elem_array(0)(3)
                     Next
 
 
                 Else
                     ' kod bez doliczania kosztu pobrania do ceny towarów
                     Dim elem_array As Object
-                    For Each elem_array In poz_array_elem1
+                    For Each elem_array In _pozycje
                         If elem_array(1) <> 0 Then
 
-                            wiersz_ramelek = klienci.AddNew
+                            element = elementy.AddNew
                             Towar_Kod = elem_array(0).ToString.Trim
-                            wiersz_ramelek.TowarKod = elem_array(0).ToString.Trim
+                            element.TowarKod = elem_array(0).ToString.Trim
 
                             Dim cena_pozycji As Double = Math.Round(elem_array(1), 2)
 
@@ -516,10 +516,10 @@ Module GenerujDokumenty
 
                             Dim cena_po_rabacie As Double = JK_MAX(Math.Round(cena_pozycji - rabat_na_sztuke, 2), 0.01)
 
-                            wiersz_ramelek.Cena0 = cena_po_rabacie
+                            element.Cena0 = cena_po_rabacie
 
-                            wiersz_ramelek.Rabat = elem_array(2)
-                            wiersz_ramelek.Ilosc = elem_array(3)
+                            element.Rabat = elem_array(2)
+                            element.Ilosc = elem_array(3)
                         End If
                     Next
 
@@ -529,12 +529,12 @@ Module GenerujDokumenty
                     If _dostawa.Count > 0 Then
                         For Each elem_array In _dostawa
                             If elem_array(1) <> 0 Then
-                                wiersz_ramelek = klienci.AddNew
+                                element = elementy.AddNew
                                 Towar_Kod = Mid(elem_array(0).ToString, 1, 40)
-                                wiersz_ramelek.TowarKod = Towar_Kod
-                                wiersz_ramelek.Cena0 = elem_array(1)
-                                wiersz_ramelek.Rabat = 0
-                                wiersz_ramelek.Ilosc = 1
+                                element.TowarKod = Towar_Kod
+                                element.Cena0 = elem_array(1)
+                                element.Rabat = 0
+                                element.Ilosc = 1
                             End If
                         Next
 
@@ -546,7 +546,7 @@ Module GenerujDokumenty
 
                 End If
 
-                If klienci.Count = 0 Then
+                If elementy.Count = 0 Then
                     JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CBłąd! Brak poprawnych pozycji dokumentu!" & vbNewLine & "Sklep: " & elem_Tablica_Sklepow(3).ToString & " id koszyka: " & _Numer_Obcy_id_order)
                     _czy_zapisac_sesje = False
                 End If
@@ -688,16 +688,16 @@ Module GenerujDokumenty
         End If
     End Sub
 
-    Private Function Dodaj_FZ(ByVal poz_array_elem As ArrayList, ByVal _waluta As String, ByVal __pom_id_delivery As Integer, ByRef _czy_zapisac_sesje As Boolean) As Boolean
+    Private Function Dodaj_FZ(ByVal _pozycje As ArrayList, ByVal _waluta As String, ByVal __pom_id_delivery As Integer, ByRef _czy_zapisac_sesje As Boolean) As Boolean
         ' -------------------------------------------------------------------------------------------------------
         Dim Ok As Boolean = True
         Dim Towar_Kod As String = ""
         Try
             Dim kategoria As CDNHeal.Kategoria
             Dim Dokument As CDNHlmn.IDokumentHaMag
-            Dim klienci As CDNBase.ClientCollection
+            Dim elementy As CDNBase.ClientCollection
 
-            If poz_array_elem.Count > 0 Then
+            If _pozycje.Count > 0 Then
 
                 Dokument = Dokumenty.AddNew
                 ' -------------------------------------------------------------------
@@ -730,17 +730,17 @@ Module GenerujDokumenty
                 If Not IsNothing(kategoria) Then Dokument.Kategoria = kategoria
 
                 ' dodawanie pozycji dokumentu
-                klienci = Dokument.Elementy
+                elementy = Dokument.Elementy
 
-                Dim wiersz_ramelek As CDNHlmn.ElementHaMag
-                For Each ttt In poz_array_elem
+                Dim element As CDNHlmn.ElementHaMag
+                For Each pozycja In _pozycje
                     My.Application.DoEvents()
-                    wiersz_ramelek = klienci.AddNew
-                    Towar_Kod = ttt(0).ToString
+                    element = elementy.AddNew
+                    Towar_Kod = pozycja(0).ToString
 
-                    wiersz_ramelek.TowarKod = ttt(0).ToString
-                    wiersz_ramelek.CenaWWD = ttt(1)
-                    wiersz_ramelek.IloscJM = ttt(2)
+                    element.TowarKod = pozycja(0).ToString
+                    element.CenaWWD = pozycja(1)
+                    element.IloscJM = pozycja(2)
                 Next
                 Dokument.NumerObcy = "Id_delivery = " & __pom_id_delivery
             Else
@@ -763,9 +763,9 @@ Module GenerujDokumenty
         If Form_Fiskal.TSB_I_FZ.Checked = True Or Form_Fiskal.TSB_I_PA.Checked = True Or Form_Fiskal.TSB_F.Checked = True Then
             Try
 
-                Dim Wylogowany As Boolean = LogowanieAutomatyczne()
+                Dim Zalogowany As Boolean = LogowanieAutomatyczne()
 
-                If Wylogowany = True Then
+                If Zalogowany = True Then
 
                     ' import FZ
                     If Form_Fiskal.TSB_I_FZ.Checked = True Then
