@@ -25,7 +25,6 @@ Module GenerujDokumenty
     Dim Application As CDNBase.Application = Nothing
 
     Function LogowanieAutomatyczne() As Boolean
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Logowanie do Optimy"
         Form_Fiskal.TS_Lewy.Refresh()
@@ -73,7 +72,6 @@ Module GenerujDokumenty
     End Sub
 
     Private Sub Ufiskalnij()
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Fiskalizacja paragonów..."
         Form_Fiskal.TS_Lewy.Refresh()
@@ -114,7 +112,6 @@ Module GenerujDokumenty
     ' ***************************************************************************************
     ' ***************************************************************************************
     Private Sub Importuj_PA()
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Importowanie paragonów..."
         Form_Fiskal.TS_Lewy.Refresh()
@@ -202,7 +199,6 @@ Module GenerujDokumenty
                         Catch ex As Exception
                             JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CNie znalazłem formy dostawy! => " & Tabela_carrier.Rows(0).Item("name").ToString.Trim & " dla id_order = " & id_order)
                             If wiersz_t("total_shipping") <> 0 Then czy_zapisac_sesje = False
-                            Dim Poprawione_tekst As Object = ""
                         End Try
                     Else
                         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CNie znalazłem formy dostawy o id_carrier: " & wiersz_t("id_carrier") & " w tabeli ps_carrier dla id_order = " & id_order)
@@ -215,7 +211,6 @@ Module GenerujDokumenty
                     Catch Blad_Platnosci As Exception
                         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CNie znalazłem formy płatności! => " & wiersz_t("payment").ToString.Trim & vbNewLine & vbNewLine & Blad_Platnosci.Message)
                         czy_zapisac_sesje = False
-                        Dim Poprawione_tekst As Object = ""
                     End Try
 
                     Dodaj_PA(wiersz_t("id_order") & "", czy_generowac_wz_do_pa, Array_Pozycje, _dostawa, _platnosc, wiersz_t("total_discounts"), wiersz_t("total_products_wt"), wiersz_t("id_address_invoice"), Sklep, czy_zapisac_sesje, wiersz_t("id_shop") = _Id_Shop_Wliczaj_Transport)
@@ -323,7 +318,6 @@ Module GenerujDokumenty
                             Dim Kontrahenci As CDNHeal.Kontrahenci = sesja_tmp.CreateObject("CDN.Kontrahenci")
 
                             Podmiot = Kontrahenci.AddNew
-                            Dim SymbolObcy As String = ""
                             Dim Nip As String
                             Nip = JK_Null(tablica_tmp.Rows(0).Item("vat_number"), "")
                             Nip = Replace(Replace(Nip, " ", ""), "-", "") & ""
@@ -510,7 +504,7 @@ Module GenerujDokumenty
 
                             Dim udzial_pozycji As Double = cena_pozycji * elem_array(3) * 100 / _kwota_koszyka / 100
 
-                            Dim kwota_rabatu_pozycji As Double = _kwota_rabatu * (cena_pozycji * elem_array(3) * 100 / _kwota_koszyka / 100)
+                            Dim kwota_rabatu_pozycji As Double = _kwota_rabatu * udzial_pozycji
 
                             Dim rabat_na_sztuke As Double = Math.Round(kwota_rabatu_pozycji / elem_array(3), 2)
 
@@ -563,7 +557,6 @@ Module GenerujDokumenty
     End Sub
 
     Private Sub Importuj_FZ()
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Importowanie faktur zakupu..."
         Form_Fiskal.TS_Lewy.Refresh()
@@ -571,7 +564,6 @@ Module GenerujDokumenty
 
 
         Dim czy_zapisac_sesje As Boolean = False
-        Dim Tablica_id_delivery As New ArrayList
 
         For Each Sklep As Object In Tablica_Sklepow_FZ
             My.Application.DoEvents()
@@ -605,7 +597,6 @@ Module GenerujDokumenty
 
                 For Each wiersz_d In Tablica.Rows
                     My.Application.DoEvents()
-                    Tablica_id_delivery.Add(wiersz_d("id"))
                     ' -------------------------------------------------------------------------------------------------------
                     ' szukanie symbolu waluty zrodla
                     Dim Tablica_waluty As DataTable = Tabela_Select_MySQL("* ", "currency", " id= " & JK_Bibliotekax_3_5.JK_Null(wiersz_d.Item("currency_id"), 1), "", Sklep(0).ToString, Sklep(1).ToString, Sklep(2).ToString, Sklep(3).ToString)
@@ -753,7 +744,6 @@ Module GenerujDokumenty
             Ok = False
             JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("#CBłąd importu FZ!" & vbNewLine & "Towar : " & Towar_Kod & vbNewLine & vbNewLine & Blad.Message)
             _czy_zapisac_sesje = False
-            Ok = False
         End Try
         Return Ok
 
@@ -880,15 +870,10 @@ Module GenerujDokumenty
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("wczytano " & Tablica_Stanow.Count & " baz stanów magazynoweych")
 
 
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Zerowanie stanów magazynowych..."
         Form_Fiskal.TS_Lewy.Refresh()
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
-
-        Dim czy_zapisac_sesje As Boolean = False
-        Dim Tablica_Id_Tw As New ArrayList
-
 
         For Each Sklep As Object In Tablica_Stanow
             My.Application.DoEvents()
@@ -934,15 +919,10 @@ Module GenerujDokumenty
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("wczytano " & Tablica_Stanow.Count & " baz stanów magazynoweych")
 
 
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Zerowanie stanów magazynowych..."
         Form_Fiskal.TS_Lewy.Refresh()
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
-
-        Dim czy_zapisac_sesje As Boolean = False
-        Dim Tablica_Id_Tw As New ArrayList
-
 
         For Each Sklep As Object In Tablica_Stanow
             My.Application.DoEvents()
@@ -990,15 +970,10 @@ Module GenerujDokumenty
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("wczytano " & Tablica_Stanow.Count & " baz stanów magazynoweych")
 
 
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Wysyłanie stanów magazynowych..."
         Form_Fiskal.TS_Lewy.Refresh()
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
-
-        Dim czy_zapisac_sesje As Boolean = False
-        Dim Tablica_Id_Tw As New ArrayList
-
 
         For Each Sklep As Object In Tablica_Stanow
             My.Application.DoEvents()
@@ -1047,15 +1022,10 @@ Module GenerujDokumenty
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis("wczytano " & Tablica_Stanow.Count & " baz stanów magazynoweych")
 
 
-        Dim Tekst_Status As String = Form_Fiskal.TSL_Status.Text
         Form_Fiskal.Refresh()
         Form_Fiskal.TSL_Status.Text = "Wysyłanie stanów magazynowych..."
         Form_Fiskal.TS_Lewy.Refresh()
         JK_Bibliotekax_3_5.Form_Status_Dodaj_Opis(Form_Fiskal.TSL_Status.Text)
-
-        Dim czy_zapisac_sesje As Boolean = False
-        Dim Tablica_Id_Tw As New ArrayList
-
 
         For Each Sklep As Object In Tablica_Stanow
             My.Application.DoEvents()
